@@ -5,8 +5,15 @@
 //   are stored under <storage>/<docId>/ (or <storage>/ without docId), 200 with the stored names.
 //   GET /<path>: the stored file <storage>/<path>, 404 when missing.
 //   With --user, every request needs those Basic credentials (401 otherwise).
+//   SignalR hub /FenroDorHub: a manager (006) connects with headers X-NomeServer and X-Password,
+//   checked against --nomeserver and --serverpassword (else PortalException 401); a web client
+//   connects with ?clientGuid=G&utente=U&nomeMacchina=M. ClientConnected / ClientDisconnected and
+//   MessageFromClient reach the managers; MessageToClient from a manager reaches the web clients.
+using System.Collections.Concurrent;
+using System.Net;
 using System.Text;
 using System.Text.Json;
+using Microsoft.AspNetCore.SignalR;
 
 var builder = WebApplication.CreateBuilder(args);
 builder.Logging.ClearProviders();
@@ -17,12 +24,14 @@ string storage = Path.GetFullPath(builder.Configuration["storage"] ?? Path.Combi
 string user = builder.Configuration["user"];
 string password = builder.Configuration["password"] ?? "";
 Directory.CreateDirectory(storage);
+builder.Services.AddSignalR();
 
 var app = builder.Build();
+app.MapHub<FenroDorHub>("/FenroDorHub");
 
 app.Use(async (ctx, next) =>
 {
-    if (!string.IsNullOrEmpty(user))
+    if (!string.IsNullOrEmpty(user) && !ctx.Request.Path.StartsWithSegments("/FenroDorHub"))
     {
         string expected = "Basic " + Convert.ToBase64String(Encoding.UTF8.GetBytes(user + ":" + password));
         if (ctx.Request.Headers.Authorization.ToString() != expected)
@@ -74,3 +83,52 @@ app.MapGet("/{**path}", (string path) =>
 });
 
 app.Run();
+
+class FenroDorHub(IConfiguration config) : Hub
+{
+    private static readonly ConcurrentDictionary<string, Dictionary<string, object>> WebClients = new();
+
+    public override async Task OnConnectedAsync()
+    {
+        var http = Context.GetHttpContext();
+        string nomeServer = http.Request.Headers["X-NomeServer"];
+        if (nomeServer != null)
+        {
+            if (nomeServer != config["nomeserver"] || http.Request.Headers["X-Password"] != config["serverpassword"])
+            {
+                Console.WriteLine("hub: server " + nomeServer + " refused");
+                await Clients.Caller.SendAsync("PortalException", new { NomeServer = nomeServer, Command = "Exception", StatusCode = HttpStatusCode.Unauthorized, Message = "Nome server o password non validi" });
+                return;
+            }
+            Console.WriteLine("hub: server " + nomeServer + " connected");
+            await Groups.AddToGroupAsync(Context.ConnectionId, "servers");
+            return;
+        }
+        var info = new Dictionary<string, object>
+        {
+            ["ClientGuid"] = (string)http.Request.Query["clientGuid"],
+            ["Utente"] = (string)http.Request.Query["utente"],
+            ["NomeMacchina"] = (string)http.Request.Query["nomeMacchina"],
+            ["ConnectionId"] = Context.ConnectionId,
+            ["ConnectionRemoteIpAddress"] = http.Connection.RemoteIpAddress?.ToString(),
+            ["Connesso"] = true,
+            ["Autenticato"] = true,
+        };
+        WebClients[Context.ConnectionId] = info;
+        await Groups.AddToGroupAsync(Context.ConnectionId, "clients");
+        await Clients.Group("servers").SendAsync("ClientConnected", info);
+    }
+
+    public override async Task OnDisconnectedAsync(Exception exception)
+    {
+        if (WebClients.TryRemove(Context.ConnectionId, out var info))
+        {
+            info["Connesso"] = false;
+            await Clients.Group("servers").SendAsync("ClientDisconnected", info);
+        }
+    }
+
+    public Task MessageToClient(string json) => Clients.Group("clients").SendAsync("MessageToClient", json);
+
+    public Task MessageFromClient(string json) => Clients.Group("servers").SendAsync("MessageFromClient", json);
+}
