@@ -15,6 +15,7 @@ namespace OAuth2Token
         internal string TenantId { get; set; }
         internal string ClientSecret { get; set; }
         internal string[] Scopes { get; set; } = new string[] { "https://outlook.office365.com/.default" };
+        internal string Authority { get; set; } = "https://login.microsoftonline.com/";
         internal string Token { get; private set; } = string.Empty;
         internal DateTime Expiration { get; private set; }
 
@@ -41,7 +42,8 @@ namespace OAuth2Token
             {
                 IConfidentialClientApplication confidentialClientApplication = ConfidentialClientApplicationBuilder
                     .Create(ClientId)
-                    .WithTenantId(TenantId)
+                    .WithAuthority(Authority, TenantId, false)
+                    .WithInstanceDiscovery(false)
                     .WithClientSecret(ClientSecret)
                     .Build();
 

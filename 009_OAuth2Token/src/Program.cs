@@ -50,7 +50,7 @@ namespace OAuth2Token
                         {
                             XmlCache.Debug = "Token is expired";
 
-                            MsOAuth2 Token365App = new MsOAuth2(ConfigSettings.ClientSecret, ConfigSettings.ClientId, ConfigSettings.TenantId);
+                            MsOAuth2 Token365App = new MsOAuth2(ConfigSettings.ClientSecret, ConfigSettings.ClientId, ConfigSettings.TenantId) { Authority = ConfigSettings.Authority };
                             // The return value is ignored; a failed fetch still writes an empty
                             // token, and the check below then reports it as expired.
                             Token365App.GetToken();

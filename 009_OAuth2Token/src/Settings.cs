@@ -20,6 +20,7 @@ namespace OAuth2Token
         public string ClientId = @"00000000-0000-0000-0000-000000000000";
         public string ClientSecret = @"00000000-0000-0000-0000-000000000000";
         public string[] Scopes = new string[] { "https://outlook.office365.com/.default" };
+        public string Authority = @"https://login.microsoftonline.com/";
 
         public Settings(string SettingsFileName)
         {
@@ -54,6 +55,7 @@ namespace OAuth2Token
                 ClientSecret = (r.Table.Columns.Contains("ClientSecret") ? r["ClientSecret"].ToString() : @"00000000-0000-0000-0000-000000000000");
                 // Several scopes are stored as one string split on '|'.
                 Scopes = (r.Table.Columns.Contains("Scopes") ? r["Scopes"].ToString() : "https://outlook.office365.com/.default").Split(_Separator);
+                Authority = (r.Table.Columns.Contains("Authority") ? r["Authority"].ToString() : @"https://login.microsoftonline.com/");
 
                 return true;
             }
@@ -96,11 +98,15 @@ namespace OAuth2Token
             cn = tbl.Columns.Add("Scopes", Type.GetType("System.String"));
             cn.ColumnMapping = MappingType.Element;
 
+            cn = tbl.Columns.Add("Authority", Type.GetType("System.String"));
+            cn.ColumnMapping = MappingType.Element;
+
             var row = tbl.NewRow();
             row["TenantId"] = TenantId;
             row["ClientId"] = ClientId;
             row["ClientSecret"] = ClientSecret;
             row["Scopes"] = string.Join(_Separator.ToString(), Scopes);
+            row["Authority"] = Authority;
             tbl.Rows.Add(row);
             // The schema is written with the data so ReadXml can rebuild the columns.
             tbl.WriteXml(_FileXml, XmlWriteMode.WriteSchema);
