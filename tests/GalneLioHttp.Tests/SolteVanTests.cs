@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Net;
-using System.Net.Sockets;
 using System.Threading;
 using GalneLio.Http;
 using Xunit;
@@ -18,7 +17,7 @@ public class SolteVanTests : IDisposable
     public SolteVanTests()
     {
         new Random(1).NextBytes(_data);
-        int port = FreePort();
+        int port = PreviewServerFixture.FreePort();
         _base = "http://127.0.0.1:" + port + "/";
         _listener.Prefixes.Add(_base);
         _listener.Start();
@@ -26,15 +25,6 @@ public class SolteVanTests : IDisposable
     }
 
     public void Dispose() { _listener.Close(); File.Delete(_file); }
-
-    private static int FreePort()
-    {
-        var l = new TcpListener(IPAddress.Loopback, 0);
-        l.Start();
-        int port = ((IPEndPoint)l.LocalEndpoint).Port;
-        l.Stop();
-        return port;
-    }
 
     private void Serve()
     {
@@ -112,7 +102,7 @@ public class SolteVanTests : IDisposable
     [Fact]
     public void Get_ClosedPort_RaisesConnectFailure()
     {
-        var sv = new SolteVan { Url = "http://127.0.0.1:" + FreePort() + "/x" };
+        var sv = new SolteVan { Url = "http://127.0.0.1:" + PreviewServerFixture.FreePort() + "/x" };
         sv.Proxy.UseSystemWebProxy = false;
         StatusCode? err = null;
         sv.Error += (n, d) => err = n;

@@ -10,15 +10,11 @@ using Xunit;
 
 public sealed class SignInServerFixture : IDisposable
 {
-    public readonly int Port;
+    public readonly int Port = PreviewServerFixture.FreePort();
     private readonly Process _server;
 
     public SignInServerFixture()
     {
-        var l = new TcpListener(IPAddress.Loopback, 0);
-        l.Start();
-        Port = ((IPEndPoint)l.LocalEndpoint).Port;
-        l.Stop();
         string dll = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SignInServer/bin/Debug/net10.0/SignInServer.dll"));
         _server = Process.Start(new ProcessStartInfo("dotnet", $"\"{dll}\" --port {Port} --clientid app1 --secret s3cret --lifetime 3600") { UseShellExecute = false, RedirectStandardOutput = true });
         _server.BeginOutputReadLine();
