@@ -684,7 +684,7 @@ Public Class DcTcp
     End Property
 
     Public Sub New()
-        pDsLog = New FenroDor.Log.DsLog
+        pDsLog = New FenroDor.Log.DsLog(My.ApplicationSettings.DcSettings.DirectoryLog, "VelviDorTcp")
         pDsComandiTCP = New FenroDor.TcpUdt.DsTcpUdtComandi
         pDsLocalize = New FenroDor.Localize.DsLocalize
 
@@ -695,9 +695,6 @@ Public Class DcTcp
         mInfoFile1 = New FenroDor.TcpUdt.DsTcpUdtInfoFile1
         mInfoDocumento1 = New FenroDor.TcpUdt.DsTcpUdtInfoDocumento1
 
-        pDsLog.PercorsoLog = My.ApplicationSettings.DcSettings.DirectoryLog
-        pDsLog.NomeLog = "VelviDorTcp"
-        pDsLog.Inizializza()
         pDsLog.EventoLog("VelviDorTcp> Inizializzato", 0)
 
         'Setup timer
@@ -932,9 +929,7 @@ Public Class DcTcp
         If Not Me.disposedValue Then
             If disposing Then
                 If Not pDsLog Is Nothing Then
-                    If pDsLog.Inizializzato Then
-                        pDsLog.Termina(False)
-                    End If
+                    pDsLog.Dispose()
                 End If
             End If
         End If
