@@ -157,7 +157,7 @@ Public Class frmSalvaPdf
                                     Color.FromKnownColor(KnownColor.ButtonFace), _
                                     Color.FromKnownColor(KnownColor.Window))
 
-        txtLarghezza.BackColor = IIf(txtAltezza.ReadOnly, _
+        txtAltezza.BackColor = IIf(txtAltezza.ReadOnly, _
                                     Color.FromKnownColor(KnownColor.ButtonFace), _
                                     Color.FromKnownColor(KnownColor.Window))
 

@@ -82,11 +82,11 @@ namespace FenroDor.Localize
         /// <summary>Il testo del pulsante dalla voce del pulsante comune.</summary>
         public void SetButton(Control button, DsLocalizeCommonButton commonButton) => button.Text = GetString(commonButton);
 
-        /// <summary>Il membro di enumType il cui GetString è text; Nothing se nessuno.</summary>
+        /// <summary>Il membro di enumType il cui GetString, o il cui nome, è text; Nothing se nessuno.</summary>
         public object GetEnumValue(string text, Type enumType)
         {
             foreach (object value in Enum.GetValues(enumType))
-                if (GetString(value) == text) return value;
+                if (GetString(value) == text || value.ToString() == text) return value;
             return null;
         }
     }
