@@ -5,7 +5,7 @@
 Friend NotInheritable Class Pilota
     Implements IDisposable
 
-    Private WithEvents mTimer As New Timer With {.Interval = 50}
+    Private WithEvents mTimer As New Timer With {.Interval = 1}
     Private ReadOnly mAzioni As New Dictionary(Of String, Action(Of Form))
     Private ReadOnly mGestiti As New HashSet(Of Form)
     Public ReadOnly Aperti As New List(Of String)
