@@ -124,7 +124,7 @@ namespace XtremeCommandBars
                 case XTPControlType.xtpControlComboBox:
                     var combo = new ToolStripComboBox();
                     control = new CommandBarComboBox();
-                    combo.SelectedIndexChanged += (s, e) => control.Execute();
+                    combo.ComboBox.SelectionChangeCommitted += (s, e) => control.Execute();
                     combo.KeyDown += (s, e) => { if (e.KeyCode == Keys.Enter) control.Execute(); };
                     item = combo;
                     break;
@@ -351,7 +351,7 @@ namespace AxXtremeCommandBars
 
         private void BeginInvokeRecalc()
         {
-            if (IsHandleCreated) BeginInvoke((MethodInvoker)RecalcLayout); else RecalcLayout();
+            if (_form.IsHandleCreated) _form.BeginInvoke((MethodInvoker)RecalcLayout); else RecalcLayout();
         }
 
         public void DeleteAll()

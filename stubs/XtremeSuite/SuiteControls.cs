@@ -28,10 +28,10 @@ namespace XtremeSuiteControls
         /// <summary>Selecting an item raises ItemClick.</summary>
         public bool Selected
         {
-            get => Item.Selected;
+            get => Owner.SelectedItem == this;
             set
             {
-                Item.Selected = value;
+                Owner.Seleziona(value ? this : null);
                 if (value) Owner.OnItemClick(this);
             }
         }
@@ -39,12 +39,8 @@ namespace XtremeSuiteControls
         /// <summary>The focused item, which becomes the selected one without an ItemClick.</summary>
         public bool Focused
         {
-            get => Item.Focused;
-            set
-            {
-                Item.Focused = value;
-                Item.Selected = value;
-            }
+            get => Owner.SelectedItem == this;
+            set => Owner.Seleziona(value ? this : null);
         }
     }
 
@@ -91,13 +87,22 @@ namespace AxXtremeSuiteControls
         {
             ListItems = new ListItems(this);
             Controls.Add(Lista);
-            Lista.ItemActivate += (s, e) => { if (SelectedItem != null) OnItemClick(SelectedItem); };
-            Lista.MouseClick += (s, e) => { if (SelectedItem != null) OnItemClick(SelectedItem); };
+            Lista.MouseClick += (s, e) =>
+            {
+                if (Lista.GetItemAt(e.X, e.Y)?.Tag is ListViewItem item) item.Selected = true;
+            };
         }
 
         public AxHost.State OcxState { get; set; }
         public ListItems ListItems { get; }
-        public ListViewItem SelectedItem => Lista.SelectedItems.Count > 0 ? (ListViewItem)Lista.SelectedItems[0].Tag : null;
+        public ListViewItem SelectedItem { get; private set; }
+
+        internal void Seleziona(ListViewItem item)
+        {
+            if (SelectedItem != null) SelectedItem.Item.Selected = false;
+            SelectedItem = item;
+            if (item != null) { item.Item.Selected = true; item.Item.Focused = true; }
+        }
 
         public void BeginInit() { }
         public void EndInit() { }
