@@ -2,7 +2,7 @@ Namespace My
 
     ''' <summary>
     ''' The part's settings: read, at each use, from the [DcSettings] section of VelviDorTCP.ini
-    ''' in the program's folder. Folders may be relative to the working folder.
+    ''' in the program's folder. Under Mono the folders must be absolute paths.
     ''' </summary>
     Friend Module ApplicationSettings
 
