@@ -196,6 +196,49 @@ Public Class AnteprimaTests
         Assert.True(Comando(enmToolsID.tid_File_Stampa).Enabled)
     End Sub
 
+    ' A5: Print... with pages 2 to 3 prints those two pages (the CUPS queue writes them to ~/PDF).
+    <Fact>
+    Public Sub A5_StampaDialogoIntervallo()
+        Apri(Documento({Pagina("uno"), Pagina("due"), Pagina("tre")}))
+        Dim CartellaPdf = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
+        Directory.CreateDirectory(CartellaPdf)
+        Dim Prima = Directory.GetFiles(CartellaPdf)
+        Using p As New Pilota
+            p.Quando("DialogForm", Sub(f)
+                                       Dim Controlli = f.Controls.Cast(Of Control)().SelectMany(Function(g) g.Controls.Cast(Of Control)()).ToList()
+                                       Controlli.OfType(Of RadioButton)().Single(Function(r) r.Text = "Pa&ges").Checked = True
+                                       Controlli.OfType(Of TextBox)().First().Text = "2"
+                                       f.AcceptButton.PerformClick()
+                                   End Sub)
+            Comando(enmToolsID.tid_File_StampaDialogo).Execute()
+        End Using
+        Dim Nuovi As String() = Nothing
+        Assert.True(SpinWait.SpinUntil(Function()
+                                           Nuovi = Directory.GetFiles(CartellaPdf).Except(Prima).ToArray()
+                                           Return Nuovi.Length > 0
+                                       End Function, 20000))
+        Thread.Sleep(1000)
+        Using pdf = PdfSharp.Pdf.IO.PdfReader.Open(Nuovi(0), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Assert.Equal(2, pdf.PageCount)
+        End Using
+    End Sub
+
+    ' A6: Save as PDF takes the legacy tool's route here and writes every page.
+    <Fact>
+    Public Sub A6_SalvaPdf()
+        Apri(Documento({Pagina("uno"), Pagina("due"), Pagina("tre")}))
+        mForm.Text = Path.Combine(mCartella, "Anteprima")
+        Using p As New Pilota
+            p.Quando("frmLicenzaPdf", Sub(f) f.AcceptButton.PerformClick())
+            p.Quando("frmSalvaPdf", Sub(f) CType(f.Controls.Find("btnOk", True)(0), Button).PerformClick())
+            p.Quando("DialogForm", Sub(f) f.AcceptButton.PerformClick())
+            Comando(enmToolsID.tid_File_Pdf).Execute()
+        End Using
+        Using pdf = PdfSharp.Pdf.IO.PdfReader.Open(Path.Combine(mCartella, "Anteprima.pdf"), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Assert.Equal(3, pdf.PageCount)
+        End Using
+    End Sub
+
     ' A7: a click on a text of the page puts it in the text box; Copy puts it on the clipboard.
     <Fact>
     Public Sub A7_CopiaTesto()

@@ -129,6 +129,28 @@ Public Class DcMetaDrawPrintTests
         Return Nuovi.FirstOrDefault()
     End Function
 
+    ' B2: the printer dialog offers pages 1..MaximumPage and PrinterSettings keeps the range chosen.
+    <Fact>
+    Public Sub B2_ShowPrinterDialog_Intervallo()
+        Dim Stampante As New DcMetaDrawPrint With {.MaximumPage = 5}
+        Dim Offerte As String() = Nothing
+        Using p As New Pilota
+            p.Quando("DialogForm", Sub(f)
+                                       Dim Controlli = f.Controls.Cast(Of Control)().SelectMany(Function(g) g.Controls.Cast(Of Control)()).ToList()
+                                       Dim Da = Controlli.OfType(Of TextBox)().ToList()
+                                       Offerte = Da.Select(Function(t) t.Text).ToArray()
+                                       Controlli.OfType(Of RadioButton)().Single(Function(r) r.Text = "Pa&ges").Checked = True
+                                       Da(0).Text = "2"
+                                       Da(1).Text = "3"
+                                       f.AcceptButton.PerformClick()
+                                   End Sub)
+            Assert.Equal(DialogResult.OK, Stampante.ShowPrinterDialog())
+        End Using
+        Assert.Equal({"1", "5"}, Offerte)
+        Assert.Equal(Drawing.Printing.PrintRange.SomePages, Stampante.PrinterSettings.PrintRange)
+        Assert.Equal({2, 3}, {Stampante.PrinterSettings.FromPage, Stampante.PrinterSettings.ToPage})
+    End Sub
+
     ' B1: the pages are printed on the default printer (CUPS' PDF queue here).
     <Fact>
     Public Sub B1_StampaDocumento()
