@@ -48,7 +48,6 @@ namespace XtremeCommandBars
             set { if (value && !_beginGroup) Parent.Controls.Separa(this); _beginGroup = value; }
         }
 
-        public string Caption { get => Item.Text; set => Item.Text = value; }
         public string ToolTipText { get => Item.ToolTipText; set => Item.ToolTipText = value; }
         public virtual string Text { get => Item.Text; set => Item.Text = value; }
         public bool Enabled { get => Item.Enabled; set => Item.Enabled = value; }
@@ -178,8 +177,6 @@ namespace XtremeCommandBars
         public bool Customizable { get; set; }
         public bool Closeable { get; set; }
         public bool ShowGripper { get => Strip.GripStyle == ToolStripGripStyle.Visible; set => Strip.GripStyle = value ? ToolStripGripStyle.Visible : ToolStripGripStyle.Hidden; }
-        public bool Visible { get => Strip.Visible; set => Strip.Visible = value; }
-
         public void EnableDocking(XTPToolBarFlags flags) => Strip.Stretch = flags.HasFlag(XTPToolBarFlags.xtpFlagStretched);
 
         /// <summary>The first command with this id on the bar (and, when recursive, in its popups).</summary>
@@ -207,7 +204,6 @@ namespace XtremeCommandBars
     public class StatusBarPane
     {
         internal readonly ToolStripStatusLabel Label = new ToolStripStatusLabel();
-        public int Id { get; internal set; }
         public string Text { get => Label.Text; set => Label.Text = value; }
         public bool Visible { get => Label.Visible; set => Label.Visible = value; }
         public int Width { get => Label.Width; set { Label.AutoSize = false; Label.Width = value; } }
@@ -227,27 +223,22 @@ namespace XtremeCommandBars
     public class StatusBar
     {
         internal readonly StatusStrip Strip = new StatusStrip { Visible = false };
-        private readonly List<StatusBarPane> _panes = new List<StatusBarPane>();
 
         public string IdleText { get; set; }
         public bool Visible { get => Strip.Visible; set => Strip.Visible = value; }
 
         public void RemoveAll()
         {
-            _panes.Clear();
             Strip.Items.Clear();
         }
 
         public StatusBarPane AddPane(int id)
         {
-            var pane = new StatusBarPane { Id = id };
+            var pane = new StatusBarPane();
             pane.Label.BorderSides = ToolStripStatusLabelBorderSides.All;
-            _panes.Add(pane);
             Strip.Items.Add(pane.Label);
             return pane;
         }
-
-        public StatusBarPane FindPane(int id) => _panes.FirstOrDefault(p => p.Id == id);
     }
 
     public class CommandBarsOptions

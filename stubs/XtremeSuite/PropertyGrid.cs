@@ -15,12 +15,10 @@ namespace XtremePropertyGrid
 
     public class PropertyGridItemColorEditor { }
 
-    public class PropertyGridItemConstraints : IEnumerable
+    public class PropertyGridItemConstraints
     {
         private readonly List<KeyValuePair<string, object>> _constraints = new List<KeyValuePair<string, object>>();
-        public int Count => _constraints.Count;
         public void Add(string caption, object value = null) => _constraints.Add(new KeyValuePair<string, object>(caption, value));
-        public IEnumerator GetEnumerator() => _constraints.GetEnumerator();
     }
 
     public class PropertyGridItem
@@ -66,12 +64,11 @@ namespace XtremePropertyGrid
     public class PropertyGridItemBool : PropertyGridItem { }
     public class PropertyGridItemColor : PropertyGridItem { }
 
-    public class PropertyGridItems : IEnumerable
+    public class PropertyGridItems
     {
         internal readonly List<PropertyGridItem> Items = new List<PropertyGridItem>();
         public int Count => Items.Count;
         public PropertyGridItem this[int index] => Items[index - 1];
-        public IEnumerator GetEnumerator() => Items.GetEnumerator();
     }
 }
 

@@ -13,16 +13,13 @@ namespace XtremeSuiteControls
         internal readonly System.Windows.Forms.ListViewItem Item;
         internal readonly AxXtremeSuiteControls.AxListView Owner;
 
-        internal ListViewItem(AxXtremeSuiteControls.AxListView owner, string key, string text)
+        internal ListViewItem(AxXtremeSuiteControls.AxListView owner, string text)
         {
             Owner = owner;
-            Key = key;
             Item = new System.Windows.Forms.ListViewItem(text) { Tag = this };
         }
 
-        public string Key { get; }
         public object Tag { get; set; }
-        public string Text { get => Item.Text; set => Item.Text = value; }
         public int Index => Item.Index + 1;
 
         /// <summary>Selecting an item raises ItemClick.</summary>
@@ -57,7 +54,7 @@ namespace XtremeSuiteControls
 
         public ListViewItem Add(object Index = null, object Key = null, object Text = null, object Icon = null)
         {
-            var item = new ListViewItem(_owner, Key?.ToString(), Text?.ToString());
+            var item = new ListViewItem(_owner, Text?.ToString());
             _items.Add(item);
             _owner.Lista.Items.Add(item.Item);
             return item;

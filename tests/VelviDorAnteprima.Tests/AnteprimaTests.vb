@@ -104,6 +104,7 @@ Public Class AnteprimaTests
         Assert.EndsWith("000001.vds", Lista.ListItems(1).Tag.ToString())
         Assert.Equal(11906.0, Disegno.OrigWidth)
         Assert.Equal("Pagina 1 di 3", Comando(enmToolsID.tid_Pagina_Corrente, XTPControlType.xtpControlEdit).Text)
+        Assert.Equal("Pronto", mForm.Controls.OfType(Of StatusStrip)().Single().Items(0).Text)
         Assert.True(Comando(enmToolsID.tid_File_Stampa).Enabled)
         Assert.True(Barra.ActiveMenuBar.FindControl(XTPControlType.xtpControlButton, enmToolsID.tid_File_Pdf, False, True).Enabled)
         Assert.False(Comando(enmToolsID.tid_Pagina_Precedente).Enabled)
