@@ -1,7 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text.RegularExpressions
 Imports FenroDor.TcpUdt
 
 <Collection("DcTcp")>
@@ -87,25 +84,15 @@ Public Class DcTcpTests
     <Fact>
     Public Sub J5_MessaggioSpezzato_KbRicevuti()
         Using s As New ServerDocumenti()
-            Dim l As New TcpListener(IPAddress.Loopback, s.Porta)
-            l.Start()
-            s.Connetti()
-            Using c = l.AcceptTcpClient(), st = c.GetStream()
-                Dim Scrivi = Sub(t As String)
-                                 Dim b = Text.Encoding.ASCII.GetBytes(t)
-                                 st.Write(b, 0, b.Length)
-                                 Threading.Thread.Sleep(300)
-                             End Sub
-                Dim strMessaggio = "%$ISC_MESSAGGIOISTANTANEO=" & New String("x"c, 1536 - 31)
-                Scrivi(strMessaggio.Substring(0, 700))
-                Scrivi(strMessaggio.Substring(700) & "[%$&]")
-                Assert.True(ServerDocumenti.Attendi(Function() s.HaEvento("NotificaMessaggio(%$ISC_MESSAGGIOISTANTANEO=, " & New String("x"c, 1536 - 31) & ")")))
-                Assert.Equal(2UI, s.Client.KbRicevuti)
-                Scrivi("%$ISC_MESSAGGIOISTANTANEO=" & New String("y"c, 1024 - 31) & "[%$&]")
-                Assert.True(ServerDocumenti.Attendi(Function() s.Eventi.Where(Function(e) e.StartsWith("Notifica")).Count() = 2))
-                Assert.Equal(2UI, s.Client.KbRicevuti)
-            End Using
-            l.Stop()
+            s.ConnettiAMano()
+            Dim strMessaggio = "%$ISC_MESSAGGIOISTANTANEO=" & New String("x"c, 1536 - 31)
+            s.Scrivi(strMessaggio.Substring(0, 700))
+            s.Scrivi(strMessaggio.Substring(700) & "[%$&]")
+            Assert.True(ServerDocumenti.Attendi(Function() s.HaEvento("NotificaMessaggio(%$ISC_MESSAGGIOISTANTANEO=, " & New String("x"c, 1536 - 31) & ")")))
+            Assert.Equal(2UI, s.Client.KbRicevuti)
+            s.Scrivi("%$ISC_MESSAGGIOISTANTANEO=" & New String("y"c, 1024 - 31) & "[%$&]")
+            Assert.True(ServerDocumenti.Attendi(Function() s.Eventi.Where(Function(e) e.StartsWith("Notifica")).Count() = 2))
+            Assert.Equal(2UI, s.Client.KbRicevuti)
         End Using
     End Sub
 

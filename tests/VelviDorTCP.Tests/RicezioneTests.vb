@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports GalneLioFileIni
 
 <Collection("DcTcp")>
@@ -64,21 +62,11 @@ Public Class RicezioneTests
     <Fact>
     Public Sub J3_NomeFuoriDallaCartellaRifiutato()
         Using s As New ServerDocumenti()
-            Dim l As New TcpListener(IPAddress.Loopback, s.Porta)
-            l.Start()
-            s.Connetti()
-            Using c = l.AcceptTcpClient(), st = c.GetStream()
-                Dim Scrivi = Sub(t As String)
-                                 Dim b = Text.Encoding.ASCII.GetBytes(t)
-                                 st.Write(b, 0, b.Length)
-                                 Threading.Thread.Sleep(300)
-                             End Sub
-                Scrivi("%$QSC_RICHIESTAINVIODOCUMENTO[%$&]")
-                Scrivi("%$ASC_INFODOCUMENTO1=D9|..\fuori.ini|5||0||0|0[%$&]")
-                Scrivi("12345")
-                Assert.True(ServerDocumenti.Attendi(Function() s.HaEvento("StatoConnessione(False, True)")))
-            End Using
-            l.Stop()
+            s.ConnettiAMano()
+            s.Scrivi("%$QSC_RICHIESTAINVIODOCUMENTO[%$&]")
+            s.Scrivi("%$ASC_INFODOCUMENTO1=D9|..\fuori.ini|5||0||0|0[%$&]")
+            s.Scrivi("12345")
+            Assert.True(ServerDocumenti.Attendi(Function() s.HaEvento("StatoConnessione(False, True)")))
             Assert.False(File.Exists(Path.Combine(s.Cartella, "fuori.ini")))
         End Using
     End Sub

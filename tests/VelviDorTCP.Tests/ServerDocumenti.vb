@@ -17,6 +17,7 @@ Public NotInheritable Class ServerDocumenti
     Public ReadOnly Pagine As New List(Of Byte())
     Private ReadOnly mUscita As New Text.StringBuilder
     Private mServer As Process
+    Private mManuale As TcpClient
     Public WithEvents Client As VelviDor.TCP.DcTcp
 
     Public Sub New(Optional ByVal Utente As String = "anna", Optional ByVal UsaCompressione As Boolean = False)
@@ -43,6 +44,22 @@ Public NotInheritable Class ServerDocumenti
     Public Sub Connetti()
         Client = New VelviDor.TCP.DcTcp
         Client.Connetti()
+    End Sub
+
+    ''' <summary>The test plays the server: the client connects to a bare listener on Porta.</summary>
+    Public Sub ConnettiAMano()
+        Dim l As New TcpListener(IPAddress.Loopback, Porta)
+        l.Start()
+        Connetti()
+        mManuale = l.AcceptTcpClient()
+        l.Stop()
+    End Sub
+
+    ''' <summary>Sends text as the hand-played server, in a read of its own.</summary>
+    Public Sub Scrivi(ByVal Testo As String)
+        Dim b = Text.Encoding.ASCII.GetBytes(Testo)
+        mManuale.GetStream().Write(b, 0, b.Length)
+        Thread.Sleep(300)
     End Sub
 
     ''' <summary>The server's printout: "&lt; " received, "&gt; " sent.</summary>
@@ -113,6 +130,7 @@ Public NotInheritable Class ServerDocumenti
         Try
             If Client IsNot Nothing AndAlso Client.Connesso Then Client.Disconnetti()
             Client?.Dispose()
+            mManuale?.Close()
             mServer?.Kill()
             mServer?.WaitForExit(5000)
         Catch
