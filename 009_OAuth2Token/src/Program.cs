@@ -50,7 +50,7 @@ namespace OAuth2Token
                         {
                             XmlCache.Debug = "Token is expired";
 
-                            MsOAuth2 Token365App = new MsOAuth2(ConfigSettings.ClientSecret, ConfigSettings.ClientId, ConfigSettings.TenantId) { Authority = ConfigSettings.Authority };
+                            MsOAuth2 Token365App = new MsOAuth2(ConfigSettings.ClientSecret, ConfigSettings.ClientId, ConfigSettings.TenantId) { Authority = ConfigSettings.Authority, Scopes = ConfigSettings.Scopes };
                             // The return value is ignored; a failed fetch still writes an empty
                             // token, and the check below then reports it as expired.
                             Token365App.GetToken();

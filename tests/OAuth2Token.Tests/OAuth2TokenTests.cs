@@ -4,6 +4,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
+using System.Text;
 using System.Threading;
 using System.Xml;
 using Xunit;
@@ -51,7 +52,7 @@ public class OAuth2TokenTests : IClassFixture<SignInServerFixture>
     {
         var tbl = new DataTable("Settings");
         foreach (var c in new[] { "TenantId", "ClientId", "ClientSecret", "Scopes", "Authority" }) tbl.Columns.Add(c);
-        tbl.Rows.Add("tenant1", "app1", secret, "https://outlook.office365.com/.default", "https://localhost:" + _srv.Port + "/");
+        tbl.Rows.Add("tenant1", "app1", secret, "https://graph.microsoft.com/.default", "https://localhost:" + _srv.Port + "/");
         tbl.WriteXml(Path.Combine(SettingsPath, file), XmlWriteMode.WriteSchema);
     }
 
@@ -96,7 +97,12 @@ public class OAuth2TokenTests : IClassFixture<SignInServerFixture>
         Assert.Equal("Token get successfully", xml["Debug"].InnerText);
         Assert.Equal("", xml["Exception"].InnerText);
         var domain = xml["Domain_contoso"];
-        Assert.Equal(3, domain["Token"].InnerText.Split('.').Length);
+        var parts = domain["Token"].InnerText.Split('.');
+        Assert.Equal(3, parts.Length);
+        // The sign-in stand-in names the requested scope as the token's audience.
+        string payload = parts[1].Replace('-', '+').Replace('_', '/');
+        payload = Encoding.UTF8.GetString(Convert.FromBase64String(payload.PadRight(payload.Length + (4 - payload.Length % 4) % 4, '=')));
+        Assert.Contains("\"aud\":\"https://graph.microsoft.com\"", payload);
         var expiration = new DateTime(long.Parse(domain["Expiration"].InnerText));
         Assert.InRange(expiration, DateTime.Now.AddMinutes(55), DateTime.Now.AddMinutes(61));
         Assert.NotNull(domain["LastRun"]);
