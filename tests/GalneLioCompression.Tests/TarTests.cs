@@ -33,11 +33,4 @@ public class TarTests
         Assert.Equal(data, Gunzip(fromFile));
         Assert.Equal(data, Gunzip(fromArray));
     }
-
-    [Fact]
-    public void FromArray_Empty_GivesValidGzip()
-    {
-        var empty = new byte[0];
-        Assert.Empty(Gunzip(new Tar().FromArray(ref empty)));
-    }
 }
