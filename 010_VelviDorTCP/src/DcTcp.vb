@@ -699,9 +699,7 @@ Public Class DcTcp
 
         'Setup timer
         tmrPing = New System.Timers.Timer(30000)
-        tmrPing.AutoReset = False
         tmrPingTimeout = New System.Timers.Timer(60000)
-        tmrPingTimeout.AutoReset = False
 
         ' Only top-level files are removed. Files that are locked or denied stay in place. If
         ' DirectoryRicezione does not exist, EnumerateFiles throws and construction fails.

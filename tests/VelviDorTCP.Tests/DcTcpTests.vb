@@ -80,6 +80,25 @@ Public Class DcTcpTests
         End Using
     End Sub
 
+    ' J2: an idle client pings a silent server after tmrPing; with a server newer than
+    ' 0001.0009.0023 and no answer within tmrPingTimeout the connection is closed.
+    <Fact>
+    Public Sub J2_PingAlServerSilenzioso_PoiChiusura()
+        Using s As New ServerDocumenti()
+            s.ConnettiAMano()
+            For Each strTimer In {"tmrPing", "tmrPingTimeout"}
+                Dim t = CType(GetType(VelviDor.TCP.DcTcp).GetProperty(strTimer, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(s.Client), Timers.Timer)
+                t.Interval = If(strTimer = "tmrPing", 500, 1500)
+            Next
+            s.Scrivi(Comandi.ServerToClient.Informa.VersioneServer & "0002.0000.0000[%$&]" & Comandi.ServerToClient.Informa.UtenteAccettato & "[%$&]")
+            Dim sw = Diagnostics.Stopwatch.StartNew()
+            Dim strInviato = s.LeggiFinoAllaChiusura(10000)
+            Assert.NotNull(strInviato)
+            Assert.InRange(sw.ElapsedMilliseconds, 1500, 9000)
+            Assert.EndsWith(Comandi.ClientToServer.Informa.ConfermoConnessione & "[%$&]" & Comandi.ClientToServer.Informa.Ping & "[%$&]", strInviato)
+        End Using
+    End Sub
+
     ' A message split across two reads is joined; KbRicevuti rounds bytes/1024 to even.
     <Fact>
     Public Sub J5_MessaggioSpezzato_KbRicevuti()

@@ -62,6 +62,23 @@ Public NotInheritable Class ServerDocumenti
         Thread.Sleep(300)
     End Sub
 
+    ''' <summary>What the client sends to the hand-played server until it closes the connection; Nothing if it is still open after Millisecondi of silence.</summary>
+    Public Function LeggiFinoAllaChiusura(ByVal Millisecondi As Integer) As String
+        Dim Flusso = mManuale.GetStream()
+        Flusso.ReadTimeout = Millisecondi
+        Dim Letto As New Text.StringBuilder
+        Dim b(4095) As Byte
+        Try
+            Do
+                Dim n = Flusso.Read(b, 0, b.Length)
+                If n = 0 Then Return Letto.ToString()
+                Letto.Append(Text.Encoding.ASCII.GetString(b, 0, n))
+            Loop
+        Catch ex As IOException
+            Return Nothing
+        End Try
+    End Function
+
     ''' <summary>The server's printout: "&lt; " received, "&gt; " sent.</summary>
     Public ReadOnly Property Uscita As String
         Get
