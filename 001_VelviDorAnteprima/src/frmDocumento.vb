@@ -80,7 +80,7 @@ Public Class frmDocumento
                 With MetaDrawPro
                     ' A missing file, or one MetaDraw cannot load as a metafile, leaves an empty
                     ' view and clears NomeFile. Either way the zoom is recomputed for the new
-                    ' picture.
+                    ' picture and shown in the zoom box.
                     .LoadPicture(mstrNomeFile,
                                  BTIS.MetaDraw.PictureSource.FromFile,
                                  BTIS.MetaDraw.PictureType.ptMetafile)
@@ -109,6 +109,7 @@ Public Class frmDocumento
                 mintZoomValore = AggiornaZoom()
             End With
         End If
+        mcbcValoreZoom.Text = mintZoomValore & "%"
     End Sub
 
     Private Sub InizializzaToolBar()
@@ -925,9 +926,9 @@ Err_ImpostaZoomManuale:
                 Dim df = My.Computer.FileSystem.GetDirectoryInfo(Pathname)
                 With .Pagine
                     Dim intConta As Integer
-                    ' Page order follows the order returned by GetFiles. The .vds names are
-                    ' six-digit page numbers, such as 000001.vds.
-                    For Each fi In (df.GetFiles("*.vds"))
+                    ' Pages are listed in name order. The .vds names are six-digit page
+                    ' numbers, such as 000001.vds, so this is page order.
+                    For Each fi In df.GetFiles("*.vds").OrderBy(Function(f) f.Name, StringComparer.Ordinal)
                         .Nuova()
                         intConta += 1
                         With mfrmMiniature.lvwPagine.ListItems.Add(, "K" & intConta.ToString, intConta.ToString, 0)

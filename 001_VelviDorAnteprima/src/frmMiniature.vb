@@ -88,9 +88,10 @@ End Sub
 Public Sub RecuperaPaginaDaTesto(ByVal strTesto As String)
 	Dim Pagina As Integer = 0
 	Try
-		' Non-numeric text leaves Pagina at 0, so nothing is selected, but the conversion error
-		' still propagates after the Finally.
+		' Non-numeric text leaves Pagina at 0: the conversion error stops here, nothing is
+		' selected and the page box shows the current page again.
 		Pagina = CType(strTesto, Integer)
+	Catch
 	Finally
 		If Pagina > 0 AndAlso Pagina <= lvwPagine.ListItems.Count Then
 			lvwPagine.ListItems(Pagina).Selected = True

@@ -4,7 +4,8 @@
 //   T <x> <y> <height> <text>        a text item, its top-left corner at x, y
 // LoadPicture throws CMetaDrawException for a file in any other form; DrawPicture draws the page.
 // As a control it shows the page at PicXSize x PicYSize twips (15 twips a pixel), scrolled by
-// PicYOfs; the wheel scrolls it, Ctrl+wheel zooms; ObjectsHitTest finds the text items at a point.
+// PicYOfs (a newly loaded page from its top); the wheel scrolls it, Ctrl+wheel zooms;
+// ObjectsHitTest finds the text items at a point.
 // The display properties that the preview window sets are kept and do nothing else.
 using System;
 using System.Collections.Generic;
@@ -194,6 +195,7 @@ namespace BTIS.MetaDraw
             _current = ObjHandle.eEmpty;
             OrigWidth = width;
             OrigHeight = height;
+            _picYOfs = 0;
             Invalidate();
         }
 

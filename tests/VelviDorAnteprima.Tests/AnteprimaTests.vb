@@ -40,6 +40,16 @@ Public Class AnteprimaTests
         Return "VDS 11906 16838" & vbLf & "T 1440 1440 400 " & Testo & vbLf
     End Function
 
+    ''' <summary>Ten pages, enough for the disk's listing order to show: page i says "pagina i", i inches down.</summary>
+    Private Shared Function DieciPagine() As String()
+        Return Enumerable.Range(1, 10).Select(Function(i) "VDS 11906 16838" & vbLf & "T 1440 " & 1440 * i & " 400 pagina " & i & vbLf).ToArray()
+    End Function
+
+    ''' <summary>The text of the page drawn.</summary>
+    Private Function Disegnata() As String
+        Return CType(GetType(BTIS.MetaDraw.MetaDraw).GetField("_items", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Disegno), List(Of BTIS.MetaDraw.MetaDraw.TextItem)).Single().Text
+    End Function
+
     ''' <summary>A1: the preview opened as its users open it, pumped until the pages are listed.</summary>
     Private Sub Apri(ByVal Intestazione As String)
         mForm = New frmDocumento(False) With {.Documento = New GalneLioDocumenti.DsDocAnteprima(Intestazione)}
@@ -96,14 +106,14 @@ Public Class AnteprimaTests
     End Function
 
     <Fact>
-    Public Sub A1_DocumentoDiTrePagine()
-        Apri(Documento({Pagina("uno"), Pagina("due"), Pagina("tre")}))
+    Public Sub A1_DocumentoDiDieciPagine()
+        Apri(Documento(DieciPagine()))
         Assert.Equal("Documento uno", mForm.Text)
-        Assert.Equal(3, Lista.ListItems.Count)
+        Assert.Equal(Enumerable.Range(1, 10).Select(Function(i) i.ToString("000000") & ".vds"), Lista.ListItems.Cast(Of XtremeSuiteControls.ListViewItem)().Select(Function(i) Path.GetFileName(i.Tag.ToString())))
         Assert.Equal(1, Lista.SelectedItem.Index)
-        Assert.EndsWith("000001.vds", Lista.ListItems(1).Tag.ToString())
+        Assert.Equal("pagina 1", Disegnata())
         Assert.Equal(11906.0, Disegno.OrigWidth)
-        Assert.Equal("Pagina 1 di 3", Comando(enmToolsID.tid_Pagina_Corrente, XTPControlType.xtpControlEdit).Text)
+        Assert.Equal("Pagina 1 di 10", Comando(enmToolsID.tid_Pagina_Corrente, XTPControlType.xtpControlEdit).Text)
         Assert.Equal("Pronto", mForm.Controls.OfType(Of StatusStrip)().Single().Items(0).Text)
         Assert.True(Comando(enmToolsID.tid_File_Stampa).Enabled)
         Assert.True(Barra.ActiveMenuBar.FindControl(XTPControlType.xtpControlButton, enmToolsID.tid_File_Pdf, False, True).Enabled)
@@ -128,28 +138,32 @@ Public Class AnteprimaTests
         Assert.Equal(1, Lista.ListItems.Count)
     End Sub
 
-    ' A2: next and previous stop at the ends; first, last and a typed page number.
+    ' A2: next and previous stop at the ends; first, last, a typed page number and a typed word.
     <Fact>
     Public Sub A2_Navigazione()
-        Apri(Documento({Pagina("uno"), Pagina("due"), Pagina("tre")}))
-        Dim Pagine As New List(Of Integer)
-        For Each Id In {enmToolsID.tid_Pagina_Successiva, enmToolsID.tid_Pagina_Successiva, enmToolsID.tid_Pagina_Successiva,
-                        enmToolsID.tid_Pagina_Prima, enmToolsID.tid_Pagina_Precedente, enmToolsID.tid_Pagina_Ultima}
+        Apri(Documento(DieciPagine()))
+        Dim Pagine As New List(Of String)
+        For Each Id In {enmToolsID.tid_Pagina_Successiva, enmToolsID.tid_Pagina_Precedente, enmToolsID.tid_Pagina_Precedente,
+                        enmToolsID.tid_Pagina_Ultima, enmToolsID.tid_Pagina_Successiva, enmToolsID.tid_Pagina_Prima}
             Comando(Id).Execute()
-            Pagine.Add(Lista.SelectedItem.Index)
+            Pagine.Add(Lista.SelectedItem.Index & " " & Disegnata())
         Next
         Dim Casella = Comando(enmToolsID.tid_Pagina_Corrente, XTPControlType.xtpControlEdit)
-        Casella.Text = "2"
-        Casella.Execute()
-        Pagine.Add(Lista.SelectedItem.Index)
-        Assert.Equal({2, 3, 3, 1, 1, 3, 2}, Pagine)
-        Assert.Equal("Pagina 2 di 3", Casella.Text)
+        For Each Testo In {"7", "tre"}
+            Casella.Text = Testo
+            Casella.Execute()
+            Pagine.Add(Lista.SelectedItem.Index & " " & Disegnata())
+        Next
+        Assert.Equal({"2 pagina 2", "1 pagina 1", "1 pagina 1", "10 pagina 10", "10 pagina 10", "1 pagina 1", "7 pagina 7", "7 pagina 7"}, Pagine)
+        Assert.Equal("Pagina 7 di 10", Casella.Text)
     End Sub
 
     ' A3: the fit modes for a 400 x 300 view of an A4 page, the typed value's rules and the floor.
     <Fact>
     Public Sub A3_Zoom()
-        Apri(Documento({Pagina("uno")}))
+        Apri(Documento(DieciPagine()))
+        ' The settings open the window fitted; the box shows the zoom applied to the loaded page.
+        Assert.Equal(CInt(Disegno.ZoomFactor * 100) & "%", Comando(enmToolsID.tid_Zoom_Value, XTPControlType.xtpControlComboBox).Text)
         Disegno.Size = New Drawing.Size(400, 300)
         ' Room 5685 x 4440 twips for 11906 x 16838: the height limits the window fit.
         Assert.Equal("26%", Zoom(enmToolsID.tid_Zoom_AdattaFinestra))
@@ -197,10 +211,10 @@ Public Class AnteprimaTests
         Assert.True(Comando(enmToolsID.tid_File_Stampa).Enabled)
     End Sub
 
-    ' A5: Print... with pages 2 to 3 prints those two pages (the CUPS queue writes them to ~/PDF).
+    ' A5: Print... with pages 2 to 4 prints those pages (the CUPS queue writes them to ~/PDF).
     <Fact>
     Public Sub A5_StampaDialogoIntervallo()
-        Apri(Documento({Pagina("uno"), Pagina("due"), Pagina("tre")}))
+        Apri(Documento(DieciPagine()))
         Dim CartellaPdf = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
         Directory.CreateDirectory(CartellaPdf)
         Dim Prima = Directory.GetFiles(CartellaPdf)
@@ -209,6 +223,7 @@ Public Class AnteprimaTests
                                        Dim Controlli = f.Controls.Cast(Of Control)().SelectMany(Function(g) g.Controls.Cast(Of Control)()).ToList()
                                        Controlli.OfType(Of RadioButton)().Single(Function(r) r.Text = "Pa&ges").Checked = True
                                        Controlli.OfType(Of TextBox)().First().Text = "2"
+                                       Controlli.OfType(Of TextBox)().ElementAt(1).Text = "4"
                                        f.AcceptButton.PerformClick()
                                    End Sub)
             Comando(enmToolsID.tid_File_StampaDialogo).Execute()
@@ -219,15 +234,15 @@ Public Class AnteprimaTests
                                            Return Nuovi.Length > 0
                                        End Function, 20000))
         Thread.Sleep(1000)
-        Using pdf = PdfSharp.Pdf.IO.PdfReader.Open(Nuovi(0), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
-            Assert.Equal(2, pdf.PageCount)
+        Using p = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("pdftotext", """" & Nuovi(0) & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.Equal({"pagina 2", "pagina 3", "pagina 4"}, p.StandardOutput.ReadToEnd().Split({vbLf, vbFormFeed}, StringSplitOptions.RemoveEmptyEntries))
         End Using
     End Sub
 
-    ' A6: Save as PDF takes the legacy tool's route here and writes every page.
+    ' A6: Save as PDF takes the legacy tool's route here and writes every page, in order.
     <Fact>
     Public Sub A6_SalvaPdf()
-        Apri(Documento({Pagina("uno"), Pagina("due"), Pagina("tre")}))
+        Apri(Documento(DieciPagine()))
         mForm.Text = Path.Combine(mCartella, "Anteprima")
         Using p As New Pilota
             p.Quando("frmLicenzaPdf", Sub(f) f.AcceptButton.PerformClick())
@@ -235,9 +250,24 @@ Public Class AnteprimaTests
             p.Quando("DialogForm", Sub(f) f.AcceptButton.PerformClick())
             Comando(enmToolsID.tid_File_Pdf).Execute()
         End Using
-        Using pdf = PdfSharp.Pdf.IO.PdfReader.Open(Path.Combine(mCartella, "Anteprima.pdf"), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
-            Assert.Equal(3, pdf.PageCount)
+        ' The pages are images: page i's text line is i inches down, so in page order the first
+        ' dark row of each page, drawn by pdftoppm, goes down.
+        Using p = Diagnostics.Process.Start("pdftoppm", String.Format("-r 20 -gray ""{0}"" ""{1}""", Path.Combine(mCartella, "Anteprima.pdf"), Path.Combine(mCartella, "pg")))
+            p.WaitForExit()
         End Using
+        Dim Righe = Directory.GetFiles(mCartella, "pg*.pgm").OrderBy(Function(f) f, StringComparer.Ordinal).Select(
+            Function(f)
+                ' "P5", "<width> <height>", "255", each on a line, then a byte a pixel.
+                Dim b = File.ReadAllBytes(f)
+                Dim Inizio = 0
+                For i = 1 To 3
+                    Inizio = Array.IndexOf(b, CByte(10), Inizio) + 1
+                Next
+                Dim Larghezza = CInt(Text.Encoding.ASCII.GetString(b, 3, 8).Split(" "c)(0))
+                Return (Array.FindIndex(b, Inizio, Function(x) x < 160) - Inizio) \ Larghezza
+            End Function).ToList()
+        Assert.Equal(10, Righe.Count)
+        Assert.Equal(Righe.OrderBy(Function(r) r).Distinct(), Righe)
     End Sub
 
     ' A7: a click on a text of the page puts it in the text box; Copy puts it on the clipboard.
