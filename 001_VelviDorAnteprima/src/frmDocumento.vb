@@ -580,7 +580,8 @@ Err_ImpostaZoomManuale:
 
         Catch Err As BTIS.MetaDraw.CMetaDrawException
             ' After a MetaDraw failure, the mode falls back to manual and the picture returns to
-            ' its original size. Any error raised during that fallback is swallowed.
+            ' its original size, which is 100%. Any error raised during that fallback is swallowed.
+            AggiornaZoom = 100
             Try
                 menmZoomModalita = FenroDor.Localize.DsLocalize.DsLocalizeZoomModalita.zmPrevValue
                 MetaDrawPro.PicXSize = DimensioneOriginaleX
@@ -1033,6 +1034,8 @@ FINE:
         ' The timer is stopped first, so loading runs once per call to CaricaDocumento.
         tmrCaricaDocumento.Enabled = False
         CaricaDocumentoInterno()
+        ' A window closed while loading has released its panes and bars, so nothing more is done.
+        If mobjDocumento Is Nothing Then Exit Sub
         ' Print and PDF are enabled only when at least one page was found. The PDF button is set
         ' both on the toolbar and in the menu.
         Dim HasPagine As Boolean = (mfrmMiniature.lvwPagine.ListItems.Count > 0)

@@ -45,7 +45,8 @@ Friend Module modProperyGrid
         Dim Item As XtremePropertyGrid.PropertyGridItem
 
         Item = PropertyGrid.AddCategory(pDsLocalize.GetString(Title))
-        Item.Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
+        ' A text title has no enum number behind it, so the item keeps Id 0.
+        Item.Id = 0
         Item.Description = pDsLocalize.GetDescription(Title)
         Item.Expanded = True
 
@@ -56,7 +57,7 @@ Friend Module modProperyGrid
         Dim Item As XtremePropertyGrid.PropertyGridItem
 
         Item = PropertyGrid.AddCategory(pDsLocalize.GetString(Title))
-        Item.Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
+        Item.Id = 0
         Item.Description = pDsLocalize.GetDescription(Title)
         Item.Expanded = Expanded
 
@@ -95,7 +96,7 @@ Friend Module modProperyGrid
         Dim Item As XtremePropertyGrid.PropertyGridItem
 
         Item = Category.AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemCategory, pDsLocalize.GetString(Title))
-        Item.Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
+        Item.Id = 0
         Item.Description = pDsLocalize.GetDescription(Title)
         Item.Expanded = True
 
@@ -106,7 +107,7 @@ Friend Module modProperyGrid
         Dim Item As XtremePropertyGrid.PropertyGridItem
 
         Item = Category.AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemCategory, pDsLocalize.GetString(Title))
-        Item.Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
+        Item.Id = 0
         Item.Description = pDsLocalize.GetDescription(Title)
         Item.Expanded = Expanded
 
@@ -211,7 +212,7 @@ Friend Module modProperyGrid
                                        ByVal Title As System.Enum, ByVal Value As Boolean) As XtremePropertyGrid.PropertyGridItemBool
         Dim Item As XtremePropertyGrid.PropertyGridItemBool
 
-        Item = CType(PropertyGrid.Categories(PropertyGrid.Categories.Count).AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemString, pDsLocalize.GetString(Title), Value), XtremePropertyGrid.PropertyGridItemBool)
+        Item = CType(PropertyGrid.Categories(PropertyGrid.Categories.Count).AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemBool, pDsLocalize.GetString(Title), Value), XtremePropertyGrid.PropertyGridItemBool)
         With Item
             .Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
             .Description = pDsLocalize.GetDescription(Title)
@@ -225,7 +226,7 @@ Friend Module modProperyGrid
                                      ByVal Value As XtremePropertyGrid.PropertyGridItemColorEditor) As XtremePropertyGrid.PropertyGridItemColor
         Dim Item As XtremePropertyGrid.PropertyGridItemColor
 
-        Item = CType(PropertyGrid.Categories(PropertyGrid.Categories.Count).AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemString, pDsLocalize.GetString(Title), Value), XtremePropertyGrid.PropertyGridItemColor)
+        Item = CType(PropertyGrid.Categories(PropertyGrid.Categories.Count).AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemColor, pDsLocalize.GetString(Title), Value), XtremePropertyGrid.PropertyGridItemColor)
         With Item
             .Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
             .Description = pDsLocalize.GetDescription(Title)
@@ -278,7 +279,7 @@ Friend Module modProperyGrid
         Dim Item As XtremePropertyGrid.PropertyGridItem
         Dim ItemValue As Object
 
-        Item = PropertyGrid.Categories(PropertyGrid.Categories.Count).AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemString, pDsLocalize.GetString(Title), Value)
+        Item = PropertyGrid.Categories(PropertyGrid.Categories.Count).AddChildItem(XtremePropertyGrid.PropertyItemType.PropertyItemString, pDsLocalize.GetString(Title), pDsLocalize.GetString(Value))
         With Item
             .Id = CInt(Title.GetType.GetField("value__").GetValue(Title))
             .Description = pDsLocalize.GetDescription(Title)

@@ -51,7 +51,7 @@ namespace XtremePropertyGrid
 
         internal static PropertyGridItem Crea(PropertyItemType type, string caption, object value)
         {
-            PropertyGridItem item = value is bool ? new PropertyGridItemBool() : value is PropertyGridItemColorEditor ? new PropertyGridItemColor() : new PropertyGridItem();
+            PropertyGridItem item = type == PropertyItemType.PropertyItemBool ? new PropertyGridItemBool() : type == PropertyItemType.PropertyItemColor ? new PropertyGridItemColor() : new PropertyGridItem();
             item.Type = type;
             item.Caption = caption;
             item.Value = value;

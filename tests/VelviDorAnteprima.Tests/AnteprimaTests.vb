@@ -293,6 +293,23 @@ Public Class AnteprimaTests
         Assert.True(Lista.Visible)
     End Sub
 
+    ' A8: the Properties pane's grid takes text titles, Boolean and colour items, and a list that
+    ' starts on its value's localized name.
+    <Fact>
+    Public Sub A8_GrigliaProprieta()
+        Apri(Documento({Pagina("uno")}))
+        Dim Griglia = Campo(Of frmProprieta)("mfrmProprieta").Controls("xpgProprieta")
+        Dim Aggiungi = Function(Nome As String, Argomenti As Object()) GetType(frmDocumento).Assembly.GetType("VelviDor.Anteprima.modProperyGrid").InvokeMember(Nome, BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Static, Nothing, Nothing, Argomenti)
+        Aggiungi("AddCategory", {Griglia, "Documento", False})
+        Dim Categoria = CType(Aggiungi("AddCategory", {Griglia, "Documento"}), XtremePropertyGrid.PropertyGridItem)
+        Aggiungi("AddSubCategory", {Categoria, "Pagina"})
+        Aggiungi("AddSubCategory", {Categoria, "Pagina", False})
+        Assert.IsType(Of XtremePropertyGrid.PropertyGridItemBool)(Aggiungi("AddPropertyBoolean", {Griglia, enmToolsID.tid_Zoom_In, True}))
+        Assert.IsType(Of XtremePropertyGrid.PropertyGridItemColor)(Aggiungi("AddPropertyColor", {Griglia, enmToolsID.tid_Zoom_Out, New XtremePropertyGrid.PropertyGridItemColorEditor}))
+        Dim Elenco = CType(Aggiungi("AddPropertyList", {Griglia, enmToolsID.tid_Zoom_Value, FenroDor.Localize.DsLocalize.DsLocalizeZoomModalita.zmAdjustWindow}), XtremePropertyGrid.PropertyGridItem)
+        Assert.Equal("Adatta alla finestra", Elenco.Value)
+    End Sub
+
     ' A9: the registry's ProductName, classified.
     <Fact>
     Public Sub A9_GetWindowsVersion()
