@@ -209,10 +209,10 @@ namespace GalneLio.Http
                 mintReadBytes = 0;
                 try
                 {
-                    // The random dc query parameter changes the address on each call, so no
-                    // intermediate cache can return an old copy. It is appended with "&" when the
-                    // URL already has a query string, and with "?" otherwise.
-                    mobjStream = mobjWebClient.OpenRead(Url + (Url.Contains("?") ? "&" : "?") + "dc=" + Environment.TickCount.ToString());
+                    // With Cache off, the random dc query parameter changes the address on each
+                    // call, so no intermediate cache can return an old copy. It is appended with
+                    // "&" when the URL already has a query string, and with "?" otherwise.
+                    mobjStream = mobjWebClient.OpenRead(Cache ? Url : Url + (Url.Contains("?") ? "&" : "?") + "dc=" + Environment.TickCount.ToString());
                     mobjFile = new FileStream(FilePath, FileMode.Create);
                     // The download then continues on a thread-pool thread through AsynDownload, so
                     // Get returns at once. Progress, Error and State are raised from that thread,
@@ -221,6 +221,10 @@ namespace GalneLio.Http
                 }
                 catch (Exception ex)
                 {
+                    // What was opened is closed again.
+                    mobjStream?.Close();
+                    mobjFile?.Close();
+                    mobjWebClient.Dispose();
                     // The inner exception's message is kept when one exists, while StatusText and
                     // the event always carry the outer message.
                     if (ex.InnerException != null) ExceptionMessage = ex.InnerException.Message;
@@ -258,16 +262,19 @@ namespace GalneLio.Http
                     WebReq.Credentials = new NetworkCredential(User, Password);
                 }
                 HttpWebResponse WebRes = WebReq.GetResponse() as HttpWebResponse;
-                // Only the headers are needed, so the response is closed right away. Its
-                // properties stay readable after Close.
-                WebRes.Close();
+                // Only the headers are needed, so the response is closed once they are read: a
+                // closed response may refuse its properties.
                 Status = (StatusCode)WebRes.StatusCode;
                 StatusText = WebRes.StatusDescription;
-                return (int)WebRes.ContentLength;
+                int Length = (int)WebRes.ContentLength;
+                WebRes.Close();
+                return Length;
             }
             catch (WebException ex)
             {
                 // The value is the numeric WebExceptionStatus of the failure, not an HTTP code.
+                // An HTTP error's response is closed, so its connection is freed.
+                ex.Response?.Close();
                 Status = (StatusCode)ex.Status;
                 StatusText = ex.Message;
                 Error?.Invoke(Status, ex.Message);
@@ -324,9 +331,10 @@ namespace GalneLio.Http
             catch (Exception ex)
             {
                 // Every failure during the transfer closes the streams and the client. The file
-                // keeps whatever was written up to that point.
+                // keeps whatever was written up to that point; after a failed write (a full disk)
+                // its Close throws again on the rest of its buffer, and it is closed all the same.
                 mobjStream.Close();
-                mobjFile.Close();
+                try { mobjFile.Close(); } catch (IOException) { }
                 mobjWebClient.Dispose();
                 // Only an exact WebException takes this branch. It reports the request's
                 // WebException status and leaves ExceptionMessage unchanged.
@@ -344,6 +352,9 @@ namespace GalneLio.Http
                     StatusText = ex.Message;
                     Error?.Invoke(StatusCode.UnknownError, ex.Message);
                 }
+                // State follows Error, as when the open fails, so a client waiting for the end is
+                // notified.
+                State?.Invoke();
             }
         }
 

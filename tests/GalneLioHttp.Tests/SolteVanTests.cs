@@ -58,17 +58,17 @@ public class SolteVanTests : IDisposable
         }
     }
 
-    private SolteVan Run(string path, string user, out List<int> progress, out List<StatusCode> errors, Action<SolteVan> onProgress = null)
+    private SolteVan Run(string path, string user, out List<int> progress, out List<StatusCode> errors, Action<SolteVan> onProgress = null, string file = null)
     {
         var sv = new SolteVan { Url = _base + path };
         sv.Proxy.UseSystemWebProxy = false;
         var done = new ManualResetEvent(false);
         var p = new List<int>(); var e = new List<StatusCode>();
         sv.Progress += (count, size) => { Assert.Equal(_data.Length, size); p.Add(count); onProgress?.Invoke(sv); };
-        sv.Error += (n, d) => { e.Add(n); done.Set(); };
+        sv.Error += (n, d) => e.Add(n);
         sv.State += () => done.Set();
         sv.Inizializza();
-        sv.Get(_file, user, "segreta");
+        sv.Get(file ?? _file, user, "segreta");
         Assert.True(done.WaitOne(10000));
         Thread.Sleep(100);
         progress = p; errors = e;
@@ -97,6 +97,16 @@ public class SolteVanTests : IDisposable
         Assert.Contains("404", sv.StatusText);
         Assert.Empty(progress);
         Assert.Equal(0, new FileInfo(_file).Length);
+    }
+
+    [Fact]
+    public void Get_WriteFails_ErrorThenState()
+    {
+        // The disk is full partway (/dev/full): Error, then State ends the download.
+        var sv = Run("file.bin", null, out var progress, out var errors, null, "/dev/full");
+        Assert.Equal(new List<StatusCode> { StatusCode.UnknownError }, errors);
+        Assert.Equal(StatusCode.UnknownError, sv.Status);
+        Assert.True(progress[progress.Count - 1] < _data.Length);
     }
 
     [Fact]
