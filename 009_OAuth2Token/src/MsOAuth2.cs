@@ -85,7 +85,8 @@ namespace OAuth2Token
 
             while (Base64String.Length % 4 != 0) Base64String += "=";
 
-            return Encoding.ASCII.GetString(Convert.FromBase64String(Base64String));
+            // The segment is base64url ('-' and '_' for '+' and '/') and the claims are UTF-8.
+            return Encoding.UTF8.GetString(Convert.FromBase64String(Base64String.Replace('-', '+').Replace('_', '/')));
         }
 
         /// <summary>
@@ -135,9 +136,10 @@ namespace OAuth2Token
                     }
                     catch (Exception ex1) //If an exception occurs close user session and break execution
                     {
-                        // On any failure before STARTTLS the session is quit and stream set to
-                        // null so the TLS part is skipped.
+                        // On any failure before STARTTLS the session is quit, the stream closed
+                        // and the failure passed on to the caller.
                         Console.WriteLine(ex1.Message); WriteNetworkStream(stream, "QUIT"); stream.Close(); stream = null;
+                        throw;
                     }
                     // The STARTTLS reply is read here, outside the try, so a failure reading it is
                     // not caught by the block above.
@@ -151,6 +153,7 @@ namespace OAuth2Token
                             // Create an SSL stream that will close the client's stream.
                             using (_sslStream = new SslStream(stream))
                             {
+                                Exception failure = null;
                                 // The server name must match the name on the server certificate.
                                 _sslStream.AuthenticateAsClient("outlook.office365.com");
 
@@ -195,22 +198,27 @@ namespace OAuth2Token
                                     // A line holding only "." ends the DATA section.
                                     WriteSSLStream("Subject: OAuth SMTP Test Message" + Environment.NewLine + Environment.NewLine + "This is a test." + Environment.NewLine + "." + Environment.NewLine);  //Actual message
 
-                                    ReadSSLStream();
+                                    if (!ReadSSLStream().StartsWith("250"))
+                                        throw new Exception("Message not accepted");
 
                                 }
                                 catch (Exception ex2)
                                 {
                                     Console.WriteLine(ex2.Message);
+                                    failure = ex2;
                                 }
                                 // QUIT is sent even after a failure in the try above, so the
-                                // server closes the session cleanly.
+                                // server closes the session cleanly; the failure then goes on to
+                                // the caller.
                                 WriteSSLStream("QUIT");
                                 ReadSSLStream();
 
                                 Console.WriteLine("Closing connection");
+                                if (failure != null) throw failure;
 
                             }
                         }
+                        else throw new Exception("Failed on STARTTLS");
                     }
                     if (stream != null) stream.Close();
                 }

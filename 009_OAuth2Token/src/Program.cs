@@ -82,11 +82,11 @@ namespace OAuth2Token
             }
             catch (Exception ex)
             {
-                // Reached when the XmlOAuth2Token constructor or a setter throws; args[0] throws
-                // again here if there were no arguments.
+                // Reached when the XmlOAuth2Token constructor or a setter throws; the arguments are
+                // joined, so none reads as ''.
                 new XmlOAuth2Token("Settings")
                 {
-                    Debug = "Invalid args '" + args[0] + "'",
+                    Debug = "Invalid args '" + string.Join(" ", args) + "'",
                     LastStart = DateTime.Now,
                     Exception = ex.Message,
                     LastEnd = DateTime.Now,

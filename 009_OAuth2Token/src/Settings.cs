@@ -37,11 +37,12 @@ namespace OAuth2Token
         {
             var tbSettings = LoadTable();
 
-            // When the file is missing or unreadable a template is written and the folder opened,
-            // and Load reports false so the caller stops.
+            // When the file is missing or unreadable the folder is opened, and Load reports false so
+            // the caller stops. Only a missing file is written as a template: an unreadable one
+            // keeps the user's values for mending.
             if (tbSettings == null)
             {
-                Save();
+                if (!File.Exists(_FileXml)) Save();
                 Process.Start(SettingsPath);
                 return false;
             }
@@ -63,8 +64,7 @@ namespace OAuth2Token
         }
 
         /// <summary>
-        /// A parse error returns null, the same as a missing file, so Load overwrites the bad file
-        /// with the template.
+        /// A parse error returns null, the same as a missing file.
         /// </summary>
         private DataTable LoadTable() => File.Exists(_FileXml) ?
             ((Func<DataTable>)(() =>

@@ -4,6 +4,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Text;
 using System.Threading;
 using System.Xml;
@@ -77,6 +78,25 @@ public class OAuth2TokenTests : IClassFixture<SignInServerFixture>
         tbl.ReadXml(Path.Combine(SettingsPath, "Settings.xml"));
         Assert.Equal("00000000-0000-0000-0000-000000000000", tbl.Rows[0]["ClientId"]);
         Assert.Equal("https://login.microsoftonline.com/", tbl.Rows[0]["Authority"]);
+    }
+
+    [Fact]
+    public void UnreadableSettingsFile_KeptAndFails()
+    {
+        string file = Path.Combine(SettingsPath, "contoso.xml");
+        File.WriteAllText(file, "<Settings><ClientId>app1</ClientId>");
+        Assert.NotEqual("", Run("contoso")["Exception"].InnerText);
+        Assert.Equal("<Settings><ClientId>app1</ClientId>", File.ReadAllText(file));
+    }
+
+    [Fact]
+    public void DecodeToken_Base64UrlUtf8Payload()
+    {
+        var type = typeof(OAuth2Token.MemoryFile).Assembly.GetType("OAuth2Token.MsOAuth2");
+        object token = Activator.CreateInstance(type, true);
+        // {"name":"Zoë"}: base64url with '_', and a non-ASCII letter.
+        type.GetProperty("Token", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(token, "eyJhbGciOiJub25lIn0.eyJuYW1lIjoiWm_DqyJ9.c2ln");
+        Assert.Equal("{\"name\":\"Zoë\"}", type.GetMethod("DecodeToken", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(token, null));
     }
 
     [Fact]
