@@ -491,10 +491,12 @@ Public Class DcTcp
                             ElseIf strComando = pDsComandiTCP.ServerToClient.Richieste.RichiestaInvioDocumento Then
                                 mAttivita.Codice = DcTcpAttività.enmDcTcpConnessioneAttivita.dctca_ChiedoInfoDocumento1DaRicevere
                                 ' Per-document state is reset before InfoDocumento1 is
-                                ' requested.
+                                ' requested. A linked document never sets the duplicate flag
+                                ' itself, so it must not inherit it from the one before.
                                 mInfoDocumento1.Buffer = Nothing
                                 mblnAnnullaRicezioneDocumento = False
                                 mblnDocumentoVuoto = False
+                                mblnDocumentoDuplicato = False
 
                                 InviaMessaggio(pDsComandiTCP.ClientToServer.Richieste.InfoDocumento1DaRicevere)
 
@@ -643,7 +645,8 @@ Public Class DcTcp
 
         AddHandler AsyncDisconnect.Completed, AddressOf CallBackDisconnection
 
-        mTcp.Client.DisconnectAsync(AsyncDisconnect)
+        ' A disconnect that completes at once raises no Completed, so it is reported here.
+        If Not mTcp.Client.DisconnectAsync(AsyncDisconnect) Then CallBackDisconnection(mTcp.Client, AsyncDisconnect)
 
     End Function
 
@@ -926,6 +929,9 @@ Public Class DcTcp
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
+                tmrPing.Dispose()
+                tmrPingTimeout.Dispose()
+                If mTcp IsNot Nothing Then mTcp.Close()
                 If Not pDsLog Is Nothing Then
                     pDsLog.Dispose()
                 End If

@@ -17,18 +17,20 @@ Public Class RicezioneTests
         Return strCartella
     End Function
 
-    ' J3, J4: a document with two pages, the same document again (duplicate), an empty document.
+    ' J3, J4: a document with two pages, the same document again (duplicate), a linked document
+    ' (received whole after the duplicate), an empty document.
     <Fact>
     Public Sub J3_J4_DocumentoDuplicatoEVuoto()
         Using s As New ServerDocumenti()
             Dim strD1 = Documento(s, "D1", 2)
-            s.Avvia(String.Format("--utenti anna --documento ""{0}"" --documento ""{0}"" --documento ""{1}""", strD1, Documento(s, "D2", 0)))
+            s.Avvia(String.Format("--utenti anna --documento ""{0}"" --documento ""{0}"" --collegato ""{1}"" --documento ""{2}""", strD1, Documento(s, "D4", 1), Documento(s, "D2", 0)))
             s.Connetti()
             Assert.True(ServerDocumenti.Attendi(Function() s.HaEvento("FineRicezioneDocumento(D2, False, True)")), String.Join(vbLf, s.Eventi))
 
             Assert.Equal({"InizioRicezioneDocumento(D1, D1.ini)", "PaginaRicevuta(D1, 000001.vds)", "PaginaRicevuta(D1, 000002.vds)", "FineRicezioneDocumento(D1, False, False)",
                           "InizioRicezioneDocumento(D1, D1.ini)", "FineRicezioneDocumento(D1, True, False)",
-                          "InizioRicezioneDocumento(D2, D2.ini)", "NotificaMessaggio(%$ISC_DOCUMENTOVUOTO=, D2)"}, s.Eventi.Skip(1).Take(8))
+                          "PaginaRicevuta(D4, 000001.vds)", "FineRicezioneDocumento(D4, False, False)",
+                          "InizioRicezioneDocumento(D2, D2.ini)", "NotificaMessaggio(%$ISC_DOCUMENTOVUOTO=, D2)"}, s.Eventi.Skip(1).Take(10))
             Assert.Equal(File.ReadAllBytes(Path.Combine(strD1, "000002.vds")), s.Pagine(1))
             Dim strDocumenti = Path.Combine(s.Cartella, "Documenti")
             Assert.Equal(strDocumenti, New DsFileIni().ReadIniString(Path.Combine(strDocumenti, "D1.ini"), "Collegati", "Percorso1", "", 255))
