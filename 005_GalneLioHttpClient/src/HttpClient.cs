@@ -122,12 +122,12 @@ public void HttpDownload(string url, string filePath, string fileName, object ob
             DsHttpEventi httpEvent = (DsHttpEventi)objHttpEvent;
             Task.Run(async () =>
             {
-                // If fileName is an absolute path, Path.Combine ignores filePath and the file is
-                // written there.
-                string file = Path.Combine(filePath, fileName);
-
                 try
                 {
+                    // If fileName is an absolute path, Path.Combine ignores filePath and the file is
+                    // written there. A missing name throws here, inside the try, and is reported.
+                    string file = Path.Combine(filePath, fileName);
+
                     using (var request = new System.Net.Http.HttpRequestMessage(System.Net.Http.HttpMethod.Get, url))
                     {
                         // Asks caches along the way neither to serve nor to keep a stored copy, so
@@ -197,11 +197,12 @@ public void HttpUpload(string url, string filePath, string fileName, object objH
 
             Task.Run(async () =>
             {
-                string file = Path.Combine(filePath, fileName);
                 Stream streamContentSource = null; // Flusso di invio specifico (Memory o FileStream)
 
                 try
                 {
+                    string file = Path.Combine(filePath, fileName);
+
                     // A missing file reports error 16 before any stream is opened, so the finally
                     // below has nothing to close.
                     if (!File.Exists(file))
@@ -400,11 +401,12 @@ public void HttpUpload(string url, string filePath, string fileName, object objH
 
             Task.Run(async () =>
             {
-                string file = Path.Combine(filePath, fileName);
                 Stream fileStream = null;
 
                 try
                 {
+                    string file = Path.Combine(filePath, fileName);
+
                     if (!File.Exists(file))
                     {
                         GeneraErrore(httpEvent, url, filePath, fileName, 16, "File da caricare non trovato sul disco.", tag);
