@@ -146,6 +146,10 @@ namespace GalneLio.SignalR
                 // Inizializza il file di log e ne memorizza il percorso in _fileLog
                 _fileLog = FileLog();
 
+                // An earlier connection is stopped and released, so its handlers no longer reach
+                // the host.
+                if (_connection != null) await _connection.DisposeAsync();
+
                 // _urlHub is set only by the PreviewServerUrl setter, so that property must be
                 // assigned before Connect.
                 _connection = new HubConnectionBuilder()
