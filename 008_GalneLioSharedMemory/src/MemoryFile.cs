@@ -25,11 +25,14 @@ namespace GalneLio.SharedMemory
         public void CreateOrOpen(string MapName)
         {
             // If a map with this name already exists it is opened, and Size only applies when the
-            // map is created.
+            // map is created. A map this object opened before is released once the new one is
+            // open, so reopening the same name keeps its text.
+            MemoryMappedFile previous = mmf;
             mmf = MemoryMappedFile.CreateOrOpen(
                 MapName,
                 Size,
                 MemoryMappedFileAccess.ReadWrite);
+            previous?.Dispose();
         }
 
         public void Write(string Text)
