@@ -31,7 +31,7 @@ Module modWindowVersion
     ''' Classifies Windows from the registry's ProductName text, not from a version number.
     ''' </summary>
     Function GetWindowsVersion() As enumWindowsVersion
-        Dim lsVersione As String, lnPos As Boolean
+        Dim lsVersione As String
         Dim lKey As Microsoft.Win32.RegistryKey
 
         lKey = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion", False)
@@ -41,32 +41,30 @@ Module modWindowVersion
         lsVersione = UCase(lKey.GetValue("ProductName", String.Empty).ToString)
         lKey.Close()
 
-        lnPos = True
-        ' Server names are tested before desktop names, and the first match wins. Each test is in
-        ' brackets: comparisons run left to right, so lnPos = InStr(...) > 0 would compare lnPos first.
-        If lnPos = (InStr(lsVersione, "SERVER 2022") > 0) Then
+        ' Server names are tested before desktop names, and the first match wins.
+        If InStr(lsVersione, "SERVER 2022") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_2022Server
-        ElseIf lnPos = (InStr(lsVersione, "SERVER 2019") > 0) Then
+        ElseIf InStr(lsVersione, "SERVER 2019") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_2019Server
-        ElseIf lnPos = (InStr(lsVersione, "SERVER 2016") > 0) Then
+        ElseIf InStr(lsVersione, "SERVER 2016") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_2016Server
-        ElseIf lnPos = (InStr(lsVersione, "SERVER 2012") > 0) Then
+        ElseIf InStr(lsVersione, "SERVER 2012") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_2012Server
-        ElseIf lnPos = (InStr(lsVersione, "SERVER 2008") > 0) Then
+        ElseIf InStr(lsVersione, "SERVER 2008") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_2008Server
 
-        ElseIf lnPos = (InStr(lsVersione, "SERVER 2003") > 0) Then
+        ElseIf InStr(lsVersione, "SERVER 2003") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_2003Server
 
-        ElseIf lnPos = (InStr(lsVersione, "WINDOWS 11") > 0) Then
+        ElseIf InStr(lsVersione, "WINDOWS 11") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_Eleven
-        ElseIf lnPos = (InStr(lsVersione, "WINDOWS 10") > 0) Then
+        ElseIf InStr(lsVersione, "WINDOWS 10") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_Ten
-        ElseIf lnPos = (InStr(lsVersione, "WINDOWS 8") > 0) Then
+        ElseIf InStr(lsVersione, "WINDOWS 8") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_Eight
-        ElseIf lnPos = (InStr(lsVersione, "WINDOWS 7") > 0) Then
+        ElseIf InStr(lsVersione, "WINDOWS 7") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_Seven
-        ElseIf lnPos = (InStr(lsVersione, "WINDOWS XP") > 0) Then
+        ElseIf InStr(lsVersione, "WINDOWS XP") > 0 Then
             GetWindowsVersion = enumWindowsVersion.wv_XP
         Else
             ' Any name not matched above, including older systems, ends up here.
