@@ -109,9 +109,9 @@ Public Class frmSalvaPdf
             Dim Altezza As Single
 
             ' The page size is looked up from the displayed text rather than from SelectedItem.
-            Dim tmp As modGenerale.DsLocalizePageSize = modGenerale.pDsLocalize.GetEnumValue(.Text, GetType(modGenerale.DsLocalizePageSize))
+            Dim DimensionePagina As modGenerale.DsLocalizePageSize = modGenerale.pDsLocalize.GetEnumValue(.Text, GetType(modGenerale.DsLocalizePageSize))
 
-            Select Case tmp
+            Select Case DimensionePagina
                 Case modGenerale.DsLocalizePageSize.dslps_A3
                     Larghezza = 29.7
                     Altezza = 42
