@@ -659,7 +659,6 @@ namespace GalneLio.SignalR
                     // The standard OLE automation marshaler CLSID, which proxies dual interfaces
                     // through the registered type library.
                     key.CreateSubKey("ProxyStubClsid32").SetValue("", "{00020424-0000-0000-C000-000000000046}"); // OLE Dual
-                    key.CreateSubKey("TypeLib").SubKeyCount.ToString();
                     using (RegistryKey tl = key.CreateSubKey("TypeLib"))
                     {
                         tl.SetValue("", typeLibGuid);
