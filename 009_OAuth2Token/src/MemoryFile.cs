@@ -41,7 +41,7 @@ namespace OAuth2Token
                 accessor.ReadArray(0, myByteArray, 0, myByteArray.Length);
                 // Trailing NUL characters from the zero padding are stripped; an all-zero block
                 // reads as an empty string.
-                return Encoding.UTF8.GetString(myByteArray, 0, myByteArray.Length).TrimEnd(new char[1]);
+                return Encoding.UTF8.GetString(myByteArray, 0, myByteArray.Length).TrimEnd('\0');
             }
         }
 

@@ -249,10 +249,9 @@ namespace OAuth2Token
         {
             // One Read returns whatever has arrived, up to 4096 bytes; responses are not assembled
             // across reads.
-            int bytes = -1;
             byte[] buffer = new byte[4096];
 
-            bytes = _sslStream.Read(buffer, 0, buffer.Length);
+            int bytes = _sslStream.Read(buffer, 0, buffer.Length);
 
             string str = Encoding.ASCII.GetString(buffer, 0, bytes);
 
@@ -274,10 +273,9 @@ namespace OAuth2Token
 
         private string ReadNetworkStream(NetworkStream Stream)
         {
-            int bytes = -1;
             byte[] buffer = new byte[4096];
 
-            bytes = Stream.Read(buffer, 0, buffer.Length);
+            int bytes = Stream.Read(buffer, 0, buffer.Length);
 
             string str = Encoding.ASCII.GetString(buffer, 0, bytes);
 
