@@ -60,10 +60,10 @@ Public Class DcTcp
         End Get
     End Property
 
-    Private mintPotaRemota As Integer
+    Private mintPortaRemota As Integer
     Public ReadOnly Property PortaRemota() As Integer
         Get
-            Return mintPotaRemota
+            Return mintPortaRemota
         End Get
     End Property
 
@@ -114,7 +114,6 @@ Public Class DcTcp
         ' Once the client is closed, a completing read raises no event.
         If mTcp IsNot Nothing AndAlso mTcp.Connected Then
             Try
-                Dim s As System.Net.Sockets.Socket = mTcp.Client
                 Dim intBytesRead As Integer = mTcp.GetStream.EndRead(ar)
 
 
@@ -421,7 +420,7 @@ Public Class DcTcp
                                 If Utente = String.Empty Then
                                     ' When no user is configured, "<machine> <user>" is sent
                                     ' instead.
-                                    Utente = Environment.MachineName.ToString & " " & Environment.UserName
+                                    Utente = Environment.MachineName & " " & Environment.UserName
                                 End If
                                 InviaMessaggio(pDsComandiTCP.ClientToServer.Risposte.Utente & Utente)
 
@@ -438,14 +437,10 @@ Public Class DcTcp
                                 ' This fixed text answers the Versione request. The assembly
                                 ' version is sent separately as VersioneClient once the user
                                 ' is accepted.
-                                InviaMessaggio(pDsComandiTCP.ClientToServer.Risposte.Versione & "01.00.01")
+                                InviaMessaggio(pDsComandiTCP.ClientToServer.Risposte.Versione & pcstVersioneServerTCP)
 
                             ElseIf strComando = pDsComandiTCP.ServerToClient.Informa.LicenzeInsufficienti Then
                                 If mTcp.Client.Connected Then
-                                    Dim AsyncDisconnect As New System.Net.Sockets.SocketAsyncEventArgs
-                                    AsyncDisconnect.UserToken = mTcp.Client
-                                    AsyncDisconnect.DisconnectReuseSocket = True
-
                                     DisconnettiAsync()
                                 End If
 
@@ -453,10 +448,6 @@ Public Class DcTcp
 
                             ElseIf strComando = pDsComandiTCP.ServerToClient.Informa.UtenteNonAccettato Then
                                 If mTcp.Client.Connected Then
-                                    Dim AsyncDisconnect As New System.Net.Sockets.SocketAsyncEventArgs
-                                    AsyncDisconnect.UserToken = mTcp.Client
-                                    AsyncDisconnect.DisconnectReuseSocket = True
-
                                     DisconnettiAsync()
                                 End If
 
@@ -598,11 +589,11 @@ Public Class DcTcp
 
         Try
             mstrIndirizzoRemoto = My.ApplicationSettings.DcSettings.IndirizzoRemoto
-            mintPotaRemota = My.ApplicationSettings.DcSettings.PortaRemota
+            mintPortaRemota = My.ApplicationSettings.DcSettings.PortaRemota
 
             ' This blocks the caller for up to 20 s. On timeout the attempt is only logged and
             ' stays pending, and CallBackConnection reports the outcome later.
-            If Not mTcp.BeginConnect(mstrIndirizzoRemoto, mintPotaRemota, AddressOf CallBackConnection, Nothing).AsyncWaitHandle.WaitOne(20000, False) Then
+            If Not mTcp.BeginConnect(mstrIndirizzoRemoto, mintPortaRemota, AddressOf CallBackConnection, Nothing).AsyncWaitHandle.WaitOne(20000, False) Then
                 pDsLog.EventoLog("Connetti_WaitOne> TimeOut", 2)
             End If
 
